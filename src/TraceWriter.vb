@@ -53,6 +53,7 @@ Class TraceWriter
         End If
         If switch_bool Then
             text_str = Common.DateToIso8601(Now) & vbTab & text_str
+            CAppLog.LogMessage(text_str)
         End If
     End Sub
 
