@@ -66,8 +66,9 @@ Class CSemaphore
         If locked_bool Then
             TraceWriter.Write(Trace_obj.TraceInfo, "CSemaphore.Lock(" & mName_str & ", " & mTimeout_int & ") " & My.Application.Info.AssemblyName & " entered")
         Else
-            ' Clearing the field on failure stops the early return from reporting a lock never
-            ' taken, and lets a later call retry.
+            ' Closing the handle and clearing the field on failure stops the early return from
+            ' reporting a lock never taken, and lets a later call retry without leaking a handle.
+            mSemaphore_obj.Dispose()
             mSemaphore_obj = Nothing
         End If
         Return locked_bool
