@@ -43,7 +43,7 @@ Class Common
     End Function
 
     Friend Shared Function ProtectedTempPath(ByVal name_str As String) As String
-        Return Path.Combine(SpecialDirectory(SpecialDirectories.Temp), "Predator", "Protected", name_str)
+        Return Path.Combine(TempPath("Protected"), name_str)
     End Function
 
     ' Starts the program and waits for it to end, at most timeout_int seconds.
