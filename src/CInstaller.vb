@@ -34,18 +34,18 @@ Public Class CInstaller
         Dim path_str As String = Me.CustomActionData("SETTINGS")
         ' Len of Nothing is 0, so a missing or empty parameter skips the copy.
         If Len(path_str) > 0 Then
-            copy_user_specified_file(path_str, Common.ProtectedTempPath("Predator_Settings_setup" & ".tmp"))
+            copy_user_specified_file(path_str, Common.ProtectedTempPath("Predator_Settings_setup.tmp"))
         End If
 
         path_str = Me.CustomActionData("LICENSE")
         If Len(path_str) > 0 Then
             ' The licence goes to TempPath, while settings and schedule go to ProtectedTempPath.
-            copy_user_specified_file(path_str, Common.TempPath("Predator_License_setup" & ".tmp"))
+            copy_user_specified_file(path_str, Common.TempPath("Predator_License_setup.tmp"))
         End If
 
         path_str = Me.CustomActionData("SCHEDULE")
         If Len(path_str) > 0 Then
-            copy_user_specified_file(path_str, Common.ProtectedTempPath("Predator_Schedule_setup" & ".tmp"))
+            copy_user_specified_file(path_str, Common.ProtectedTempPath("Predator_Schedule_setup.tmp"))
         End If
 
         TraceWriter.Write("CInstaller.Install() done")
