@@ -33,13 +33,11 @@ Class CAppLog
     End Sub
 
     Friend Shared Sub LogMessage(ByVal source_str As String, ByVal text_str As String)
-        Dim line_str As String = source_str & vbTab & text_str
-        write_line(line_str)
+        write_line(source_str & vbTab & text_str)
     End Sub
 
     Friend Shared Sub LogException(ByVal ex_obj As System.Exception)
-        Dim line_str As String = ex_obj.GetType.FullName & ": " & ex_obj.Message & vbNewLine & ex_obj.StackTrace
-        write_line(line_str)
+        write_line(ex_obj.GetType.FullName & ": " & ex_obj.Message & vbNewLine & ex_obj.StackTrace)
     End Sub
 
     ' Never throws an exception.

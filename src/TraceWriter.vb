@@ -8,8 +8,7 @@ Class TraceWriter
     ''' </summary>
     Friend Shared Property ForceTraceWrite() As Boolean
         Get
-            Dim path_str As String = ForceTraceWrite_path
-            Return File.Exists(path_str)
+            Return File.Exists(ForceTraceWrite_path)
         End Get
         Set(ByVal value As Boolean)
             Dim path_str As String = ForceTraceWrite_path
@@ -37,8 +36,7 @@ Class TraceWriter
     End Sub
 
     Friend Shared Sub Write(ByVal source_str As String, ByVal ex_obj As System.Exception)
-        Dim text_str As String = ex_obj.GetType.FullName & ": " & ex_obj.Message & vbNewLine & ex_obj.StackTrace
-        Write(source_str, text_str)
+        Write(source_str, ex_obj.GetType.FullName & ": " & ex_obj.Message & vbNewLine & ex_obj.StackTrace)
     End Sub
 
     Friend Shared Sub Write(ByVal source_str As String, ByVal text_str As String)
