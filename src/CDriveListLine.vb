@@ -60,7 +60,7 @@ Class CDriveListLine
         ret_str = ret_str & " " & Me.mTotalSize_int & "G"
         ' An empty label is left out.
         If Me.mLabel_str IsNot Nothing AndAlso Len(Me.mLabel_str) > 0 Then
-            ret_str = ret_str + " """ & Me.mLabel_str & """"
+            ret_str = ret_str & " """ & Me.mLabel_str & """"
         End If
 
         Return ret_str

@@ -45,7 +45,7 @@ Class CSemaphore
         security.AddAccessRule(rule)
 
         ' By giving the rule object "Allow" for all authenticated users, the system service process
-        ' will be able to to write to the process that the user started.
+        ' will be able to write to the process that the user started.
         '
 
         ' Create a Semaphore with local scope.
